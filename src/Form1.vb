@@ -729,7 +729,7 @@ Public Class Form1
 
         Hash = md5Hasher.ComputeHash(inputBytes)
 
-        Return Convert.ToHexString(Hash)
+        Return BitConverter.ToString(Hash).Replace("-", "")
 
     End Function
 
