@@ -1302,6 +1302,8 @@ Public Class Form1
                 cfg_file += "whitelist=false" & vbCrLf
             End If
 
+            cfg_file += "spawn=" & spawn_point_x.ToString() & "," & spawn_point_y.ToString() & "," & spawn_point_z.ToString() & vbCrLf
+
             If spawn_protect Then
                 cfg_file += "spawn_protection=true" & vbCrLf
             Else
@@ -1318,6 +1320,7 @@ Public Class Form1
             End If
 
             cfg_file += "max_players=" & max_players.ToString() & vbCrLf
+            cfg_file += "map=" & current_map & vbCrLf
 
             If read_only_map Then
                 cfg_file += "readonly=true" & vbCrLf
