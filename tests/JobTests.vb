@@ -134,7 +134,7 @@ Public Class JobTests
 
     <Fact>
     Public Sub AdminChatTogglesTheRules()
-        Using h As New Harness()
+        Using h As New Harness("whitelist.cfg", "[Whitelist]" & vbCrLf & "Dave" & vbCrLf)
             h.Start()
             Dim alice = h.Join("Alice"), bob = h.Join("Bob")
             h.Admin("/allow_water")
@@ -158,6 +158,7 @@ Public Class JobTests
 
             h.Admin("/whitelist")
             Assert.Equal("error 11", h.Connect("helo 0.1.2", "nick Carol").Expect("error"))
+            h.Join("dave")
             h.Admin("/autosave")
             Assert.False(h.Ui(Function() h.Form.chkAutosave.Checked))
             h.Admin("/idledetect")
