@@ -56,11 +56,6 @@ Friend Class Harness
         Return CType(Form.Invoke(f), T)
     End Function
 
-    ' Clique comme l'utilisateur, sans attendre la fin du traitement (la boucle du serveur y tourne).
-    Public Sub Click(button As Button)
-        Form.BeginInvoke(New Action(Sub() button.PerformClick()))
-    End Sub
-
     Public Function Log() As String
         Return Ui(Function() Form.txtChat.Text)
     End Function
