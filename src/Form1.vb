@@ -694,6 +694,7 @@ Public Class Form1
             End While
 
             running = False
+            server.Stop()
 
             For i = 0 To PlayerList.Count - 1
                 If PlayerList(i).ClientSocket IsNot Nothing Then

@@ -86,8 +86,9 @@ Friend Class Harness
         Return message
     End Function
 
-    Public Sub [Stop]()
-        Ui(Sub() Form.Button4.PerformClick())
+    ' Arrête le serveur par le bouton Arrêter, ou par la commande /quit.
+    Public Sub [Stop](Optional quit As Boolean = False)
+        If quit Then Admin("/quit") Else Ui(Sub() Form.Button4.PerformClick())
         Assert.True(serverDone.WaitOne(30000), "La boucle du serveur ne s'est pas arrêtée.")
     End Sub
 

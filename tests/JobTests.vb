@@ -102,6 +102,11 @@ Public Class JobTests
             h.Start(2)
             Assert.Contains("La carte 'monde.amp' a été chargée avec succès.", h.Log())
             Assert.Equal(Harness.Md5Hex(map, 14), h.Join("Bob").MapMD5)
+
+            h.Stop(quit:=True)
+            h.Start(3)
+            Assert.DoesNotContain("Impossible de démarrer le serveur", h.Log())
+            h.Join("Carol")
         End Using
     End Sub
 
