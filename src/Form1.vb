@@ -71,16 +71,16 @@ Public Class Form1
 
             Dim mapFile = IO.File.ReadAllBytes(current_map)
 
-            If mapFile(0) = 97 OrElse mapFile(1) = 114 OrElse mapFile(2) = 116 OrElse mapFile(3) = 51 OrElse mapFile(4) = 100 OrElse mapFile(5) = 0 OrElse mapFile(13) = 0 Then
+            If mapFile(0) = 97 AndAlso mapFile(1) = 114 AndAlso mapFile(2) = 116 AndAlso mapFile(3) = 51 AndAlso mapFile(4) = 100 AndAlso mapFile(5) = 0 AndAlso mapFile(13) = 0 Then
 
-                If chunkSizeX <= 512 AndAlso chunkSizeZ <= 512 AndAlso chunkSizeY = 64 Then
+                If mapFile(6) * 256 + mapFile(7) <= 512 AndAlso mapFile(10) * 256 + mapFile(11) <= 512 AndAlso mapFile(8) * 256 + mapFile(9) = 64 Then
 
                     chunkSizeX = mapFile(6) * 256 + mapFile(7)
                     chunkSizeY = mapFile(8) * 256 + mapFile(9)
                     chunkSizeZ = mapFile(10) * 256 + mapFile(11)
                     mapType = mapFile(12)
 
-                    ReDim chunk(128, 64, 128)
+                    ReDim chunk(chunkSizeX, chunkSizeY, chunkSizeZ)
 
                     Dim i = 0
 
@@ -171,11 +171,11 @@ Public Class Form1
             mapFile(4) = 100
 
             mapFile(5) = 0 '\0, 0x00
-            mapFile(6) = chunkSizeX / 256
+            mapFile(6) = chunkSizeX \ 256
             mapFile(7) = chunkSizeX Mod 256
-            mapFile(8) = chunkSizeY / 256
+            mapFile(8) = chunkSizeY \ 256
             mapFile(9) = chunkSizeY Mod 256
-            mapFile(10) = chunkSizeZ / 256
+            mapFile(10) = chunkSizeZ \ 256
             mapFile(11) = chunkSizeZ Mod 256
             mapFile(12) = mapType
             mapFile(13) = 0

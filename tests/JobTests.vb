@@ -33,9 +33,9 @@ Public Class JobTests
 
     <Fact>
     Public Sub StartTakesServerCfgAndLoadsItsMap()
-        Dim map(14 + 128 * 64 * 128 - 1) As Byte
-        Array.Copy(New Byte() {97, 114, 116, 51, 100, 0, 0, 128, 0, 64, 0, 128, 1, 0}, map, 14)
-        map(14 + 10 + 12 * 128 + 39 * 128 * 128) = 3
+        Dim map(14 + 160 * 64 * 144 - 1) As Byte
+        Array.Copy(New Byte() {97, 114, 116, 51, 100, 0, 0, 160, 0, 64, 0, 144, 1, 0}, map, 14)
+        map(14 + 10 + 12 * 160 + 39 * 160 * 144) = 3
         Using h As New Harness("server.cfg", Header & "spawn=10,40,12" & vbCrLf & "motd=Salut" & vbCrLf & "max_players=7" & vbCrLf &
                                "map=monde.amp" & vbCrLf & "readonly=true" & vbCrLf & "autosave=false" & vbCrLf)
             File.WriteAllBytes("monde.amp", map)
@@ -45,7 +45,7 @@ Public Class JobTests
             Assert.False(h.Ui(Function() h.Form.chkModifiable.Checked))
             Assert.False(h.Ui(Function() h.Form.chkAutosave.Checked))
             Dim alice = h.Connect("helo 0.1.2", "nick Alice", "mapd size", "spawn")
-            Assert.Equal("mapd size 128 64 128 1 " & Harness.Md5Hex(map, 14), alice.Expect("mapd size"))
+            Assert.Equal("mapd size 160 64 144 1 " & Harness.Md5Hex(map, 14), alice.Expect("mapd size"))
             Assert.Equal("spawn 10 40 12", alice.Expect("spawn"))
             alice.Expect("motd Salut")
         End Using
