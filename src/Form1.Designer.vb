@@ -356,7 +356,7 @@ Partial Class Form1
         'numMaxPlayers
         '
         Me.numMaxPlayers.Location = New System.Drawing.Point(555, 583)
-        Me.numMaxPlayers.Maximum = New Decimal(New Integer() {500, 0, 0, 0})
+        Me.numMaxPlayers.Maximum = New Decimal(New Integer() {1000, 0, 0, 0})
         Me.numMaxPlayers.Minimum = New Decimal(New Integer() {1, 0, 0, 0})
         Me.numMaxPlayers.Name = "numMaxPlayers"
         Me.numMaxPlayers.Size = New System.Drawing.Size(63, 22)

@@ -36,12 +36,12 @@ Public Class JobTests
         Dim map(14 + 160 * 64 * 144 - 1) As Byte
         Array.Copy(New Byte() {97, 114, 116, 51, 100, 0, 0, 160, 0, 64, 0, 144, 1, 0}, map, 14)
         map(14 + 10 + 12 * 160 + 39 * 160 * 144) = 3
-        Using h As New Harness("server.cfg", Header & "spawn=10,40,12" & vbCrLf & "motd=Salut" & vbCrLf & "max_players=7" & vbCrLf &
+        Using h As New Harness("server.cfg", Header & "spawn=10,40,12" & vbCrLf & "motd=Salut" & vbCrLf & "max_players=700" & vbCrLf &
                                "map=monde.amp" & vbCrLf & "readonly=true" & vbCrLf & "autosave=false" & vbCrLf)
             File.WriteAllBytes("monde.amp", map)
             h.Start()
             Assert.Contains("La carte 'monde.amp' a été chargée avec succès.", h.Log())
-            Assert.Equal(7D, h.Ui(Function() h.Form.numMaxPlayers.Value))
+            Assert.Equal(700D, h.Ui(Function() h.Form.numMaxPlayers.Value))
             Assert.False(h.Ui(Function() h.Form.chkModifiable.Checked))
             Assert.False(h.Ui(Function() h.Form.chkAutosave.Checked))
             Dim alice = h.Connect("helo 0.1.2", "nick Alice", "mapd size", "spawn")
