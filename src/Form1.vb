@@ -679,6 +679,7 @@ Public Class Form1
                                     AppendEvent("Le joueur " & PlayerList(i).Nickname & " a été déconnecté.")
                                 End If
 
+                                If PlayerList(i).ClientSocket IsNot Nothing Then PlayerList(i).ClientSocket.Close()
                                 PlayerList.RemoveAt(i)
                                 RefreshPlayerList()
                                 Continue Do

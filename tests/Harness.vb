@@ -145,6 +145,7 @@ Friend Class TestClient
     Private ReadOnly tcp As TcpClient
     Private ReadOnly stream As NetworkStream
     Private ReadOnly lines As New List(Of String)
+    Public Const Closed As String = "(connexion fermée)"
     Public MapMD5 As String
 
     Public Sub New(port As Integer)
@@ -168,6 +169,9 @@ Friend Class TestClient
             Loop
         Catch ex As Exception
         End Try
+        SyncLock lines
+            lines.Add(Closed)
+        End SyncLock
     End Sub
 
     Public Sub Send(line As String)

@@ -81,6 +81,7 @@ Public Class JobTests
             Assert.Equal("setblock 8 40 8 5", bob.Expect("setblock"))
             alice.Send("shut")
             bob.Expect("oldplayer Alice")
+            alice.Expect(TestClient.Closed)
             Harness.WaitUntil(Function() h.Players().SequenceEqual({"Bob [127.0.0.1]"}), "la liste sans Alice")
         End Using
     End Sub
