@@ -1086,7 +1086,7 @@ Public Class Form1
                                 Dim distance_y = PlayerList(i).Y - y
                                 Dim distance_z = PlayerList(i).Z - z
 
-                                Dim distance = Math.Abs(distance_x) * Math.Abs(distance_y) * Math.Abs(distance_z)
+                                Dim distance = Math.Abs(distance_x) + Math.Abs(distance_y) + Math.Abs(distance_z)
 
                                 If distance > 25 Then
 

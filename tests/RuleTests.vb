@@ -15,7 +15,7 @@ Public Class RuleTests
             For Each refusal In refusals
                 Assert.Equal(refusal.Item2, h.Connect(refusal.Item1).Expect("error"))
             Next
-            For Each refusal In {("setblock 8 40 60 5", "error 09"), ("setblock 8 41 8 8", "error 10"), ("setblock 8 41 8 31", "error 27")}
+            For Each refusal In {("setblock 8 40 60 5", "error 09"), ("setblock 8 41 8 8", "error 10"), ("setblock 8 41 8 31", "error 27"), ("playermove 40 42 8", "error 29")}
                 Dim client = h.Join("Joueur" & refusal.Item2.Substring(6))
                 client.Send(refusal.Item1)
                 Assert.Equal(refusal.Item2, client.Expect("error"))
