@@ -1199,7 +1199,7 @@ Public Class Form1
 
                         Dim distance = distance_x * distance_x + distance_y * distance_y + distance_z * distance_z
 
-                        If Not anti_cheat Then
+                        If Not anti_cheat AndAlso Not read_only_map Then
                             chunk(x, y, z) = newblock
                             SendToAll("setblock " & x.ToString() & " " & y.ToString() & " " & z.ToString() & " " & newblock.ToString())
                             Exit Select
@@ -1216,7 +1216,7 @@ Public Class Form1
                                 Exit Select
                             End If
                         Else
-                            PlayerList(i).Send("setblock " & x.ToString() & " " & y.ToString() & " " & z.ToString() & " " & newblock.ToString())
+                            PlayerList(i).Send("setblock " & x.ToString() & " " & y.ToString() & " " & z.ToString() & " " & chunk(x, y, z).ToString())
                         End If
 
                     End If

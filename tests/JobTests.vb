@@ -153,7 +153,7 @@ Public Class JobTests
 
             h.Admin("/readonly")
             alice.Send("setblock 8 41 8 5")
-            alice.Expect("setblock 8 41 8 5")
+            alice.Expect("setblock 8 41 8 0")
             h.Admin("repère")
             Assert.DoesNotContain(bob.Upto("chat sys repère"), Function(l) l.StartsWith("setblock"))
             h.Admin("/readonly")
@@ -161,6 +161,12 @@ Public Class JobTests
             h.Admin("/anticheat")
             alice.Send("setblock 100 40 100 5")
             Assert.Equal("setblock 100 40 100 5", bob.Expect("setblock"))
+            h.Admin("/readonly")
+            alice.Send("setblock 8 41 8 5")
+            alice.Expect("setblock 8 41 8 0")
+            h.Admin("repère 2")
+            Assert.DoesNotContain(bob.Upto("chat sys repère 2"), Function(l) l.StartsWith("setblock"))
+            h.Admin("/readonly")
 
             h.Admin("/whitelist")
             Assert.Equal("error 11", h.Connect("helo 0.1.2", "nick Carol").Expect("error"))
