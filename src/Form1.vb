@@ -1619,6 +1619,7 @@ Public Class Form1
                                 new_block = Convert.ToInt32(args_l(1))
                             Catch ex As Exception
                                 AppendEvent("La commande replace nécessite des paramètres numériques compris entre 0 et " & Convert.ToString(max_block - 1) & ".")
+                                Exit Select
                             End Try
 
                             If old_block < 0 Or new_block < 0 Or old_block >= max_block Or new_block >= max_block Then

@@ -131,6 +131,7 @@ Public Class JobTests
             Assert.Equal("tp 20 40 30", bob.Expect("tp "))
             h.Admin("/tp Alice Bob")
             Assert.Equal("tp 20 40 30", alice.Expect("tp "))
+            h.Admin("/replace 1 2.5")
             h.Admin("/replace 1 5")
             Assert.Equal("replace 1 5", alice.Expect("replace"))
             h.Admin("/kick Bob triche")
