@@ -618,11 +618,9 @@ Public Class Form1
                                         PlayerList(i).NoMove = 0
                                     End If
 
-                                    If PlayerList(i).X < -550 Or PlayerList(i).Y < 1024 Or PlayerList(i).Z < -550 Then
-                                        If PlayerList(i).X > chunkSizeX + 550 Or PlayerList(i).Y > 1024 Or PlayerList(i).Z > chunkSizeZ + 550 Then
-                                            PlayerList(i).Send("error 08") 'Emplacement interdit (au-delà des 550 Unités ou plus haut ou plus bas qu'il n'est permis)
-                                            PlayerList(i).MustDestroy = True
-                                        End If
+                                    If PlayerList(i).X < -550 Or PlayerList(i).Y < -1024 Or PlayerList(i).Z < -550 Or PlayerList(i).X > chunkSizeX + 550 Or PlayerList(i).Y > 1024 Or PlayerList(i).Z > chunkSizeZ + 550 Then
+                                        PlayerList(i).Send("error 08") 'Emplacement interdit (au-delà des 550 Unités ou plus haut ou plus bas qu'il n'est permis)
+                                        PlayerList(i).MustDestroy = True
                                     End If
 
                                 End If
@@ -823,7 +821,7 @@ Public Class Form1
             Select Case func
 
                 Case "helo"
-                    If args_l.Count = 1 Then
+                    If Not (args_l Is Nothing) AndAlso args_l.Count = 1 Then
 
                         If args_l(0) = gameVersion Then
                             PlayerList(i).Send("helo ok")
