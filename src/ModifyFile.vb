@@ -68,12 +68,12 @@ Public Class ModifyFile
 
     ''' <summary>
     ''' The window title is the file path, relative to the working directory, so Text must be set
-    ''' before showing; a missing file keeps the current text.
+    ''' before showing; a missing file starts from its empty header.
     ''' </summary>
     Private Sub ModifyFile_Shown(sender As Object, e As EventArgs) Handles Me.Shown
 
         Try
-            If IO.File.Exists(Me.Text) = True Then txtFileContent.Text = IO.File.ReadAllText(Me.Text, Encoding.UTF8)
+            If IO.File.Exists(Me.Text) = True Then txtFileContent.Text = IO.File.ReadAllText(Me.Text, Encoding.UTF8) Else Button3_Click(Button3, EventArgs.Empty)
         Catch ex As Exception
             MsgBox("Impossible de charger le fichier " & Me.Text & ": " & ex.Message, MsgBoxStyle.Critical, "Erreur fatale")
         End Try
